@@ -497,7 +497,7 @@ Public Class PlanBoard
         ' With a 2003-hour range and 5.8 columns, that is about 345 hours per grid line. Equal low
         ' and high dates give 0, so every label shows the same date.
         Dim HorizontalScale As Single = DateDiff(DateInterval.Hour, _LowDate, _HighDate) / PagewidthPoint
-        ZeroHour = DateDiff(DateInterval.Hour, "1-1-2000", _LowDate)
+        ZeroHour = DateDiff(DateInterval.Hour, CType("1-1-2000", Date), _LowDate)
         ' Hours per pixel of grid width. For example, 2003 / (750 - 2 - 160) is about 3.41.
         HoursPerPoint = DateDiff(DateInterval.Hour, _LowDate, _HighDate) / (Me.Parent.Width - _Spacer - _XOffset)
         ' A range of at most 24 hours gets time-only labels after the first. A range over 168
