@@ -452,7 +452,7 @@ Public Class PlanBoard
                     ElseIf bTime Then
                         ' Hours since that day's midnight. A value below one grid step means this
                         ' is the first label of a new day, so it also shows the date.
-                        If DateDiff(DateInterval.Minute, CDate(Format(tempDate, "dd-MM-yyyy")), tempDate) / 60 < HorizontalScale Then
+                        If DateDiff(DateInterval.Minute, Date.ParseExact(Format(tempDate, "dd-MM-yyyy"), "dd-MM-yyyy", Nothing), tempDate) / 60 < HorizontalScale Then
                             .Text = Format(tempDate, "dd-MM-yyyy HH:mm")
                         Else
                             .Text = Format(tempDate, "HH:mm")

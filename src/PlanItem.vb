@@ -698,15 +698,15 @@ Public Class PlanItem
       bLeftMove = False
       bRightMove = False
       bMove = False
-      If PlanItemRow Is Nothing Then Exit Sub
+      If PlanItemRow Is Nothing Or lblDatIn.Text = "" Then Exit Sub
       With PlanItemRow
-         ' The row gets dates parsed back from the label text, so they carry no time of day and
-         ' are read with the current culture. Both labels must already hold text from a hover
-         ' or drag, and both date field names must be set.
-         .Item(_LowDateName) = CDate(lblDatIn.Text)
-         _BeginDate = CDate(lblDatIn.Text)
-         .Item(_HighDateName) = CDate(lblDatOut.Text)
-         _EndDate = CDate(lblDatOut.Text)
+         ' The row gets dates parsed back from the label text with the pattern they were written
+         ' with, so they carry no time of day. A click before any hover or drag leaves the row as
+         ' it is. Both date field names must be set.
+         .Item(_LowDateName) = Date.ParseExact(lblDatIn.Text, "dd-MM-yyyy", Nothing)
+         _BeginDate = Date.ParseExact(lblDatIn.Text, "dd-MM-yyyy", Nothing)
+         .Item(_HighDateName) = Date.ParseExact(lblDatOut.Text, "dd-MM-yyyy", Nothing)
+         _EndDate = Date.ParseExact(lblDatOut.Text, "dd-MM-yyyy", Nothing)
       End With
 
    End Sub
