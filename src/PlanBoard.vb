@@ -327,6 +327,7 @@ Public Class PlanBoard
                 .RowsDataTableID = _RowsID
                 .RowsDataTableIndex = RowRow(_RowsID)
                 .RowHeight = _RowHeight
+                .Spacer = _Spacer
                 .ItemsDatatable = strdtItems
                 .ItemsDatatableID = _ItemsID
                 .ItemsHighDate = _HighDateName

@@ -160,6 +160,15 @@ Public Class PlanItem
    End Property
 
 
+   Public Property XOffSet() As Integer
+      Get
+         XOffSet = CInt(_XOffSet)
+      End Get
+      Set(ByVal Value As Integer)
+         _XOffSet = Value
+      End Set
+   End Property
+
    ''' <summary>
    ''' Hour count from 1-1-2000 that sits at the XOffSet pixel.
    ''' </summary>
@@ -273,6 +282,9 @@ Public Class PlanItem
       ' With a color field name set, the row must already have been loaded by Put(DS, Index).
       If _NameItemColor & "" <> "" Then
          Me.BackColor = CType(PlanItemRow(_NameItemColor), Color)
+      End If
+      If _NameForeColor & "" <> "" Then
+         Me.ForeColor = CType(PlanItemRow(_NameForeColor), Color)
       End If
 
       DrawItem()
@@ -409,6 +421,9 @@ Public Class PlanItem
 
       If _NameItemColor & "" <> "" Then
          Me.BackColor = CType(PlanItemRow(_NameItemColor), Color)
+      End If
+      If _NameForeColor & "" <> "" Then
+         Me.ForeColor = CType(PlanItemRow(_NameForeColor), Color)
       End If
 
       DrawItem()

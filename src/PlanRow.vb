@@ -394,6 +394,7 @@ Public Class PlanRow
                 End If
                 .Height = _RowHeight
                 .Parent = _Parent
+                .XOffSet = _XOffset
                 .ZeroHour = _ZeroHour
                 .HoursPerPoint = _HoursPerPoint
                 ' Appending "" gives an empty caption for a null name instead of an error.
