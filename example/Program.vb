@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports PlanBoardClass
 
 ' Starts a form holding a PlanBoard filled from a small DataSet.

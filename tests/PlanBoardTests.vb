@@ -1,8 +1,6 @@
-Imports System.Drawing
 Imports System.Globalization
 Imports System.Reflection
 Imports System.Threading
-Imports System.Windows.Forms
 Imports PlanBoardClass
 Imports Xunit
 
