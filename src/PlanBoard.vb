@@ -57,6 +57,14 @@ Public Class PlanBoard
     Private _ItemStatusFieldName As String = ""
     Private bDate As Boolean = False
     Private bTime As Boolean = False
+    ''' <summary>
+    ''' The axis name, title and date labels and the title font, made once and reused by every
+    ''' paint, so repaints add no controls.
+    ''' </summary>
+    Private lbl As New System.Windows.Forms.Label
+    Private lbl10 As New System.Windows.Forms.Label
+    Private _DateLabels As New List(Of System.Windows.Forms.Label)
+    Private _TitleFont As New Font("Cooper BlkIt Bt", 25, FontStyle.Bold)
     Public Sub New()
         With Me
             .Top = 0
@@ -305,9 +313,9 @@ Public Class PlanBoard
         ' range stays in place.
         If i >= iItems OrElse Ds.Tables(strdtItems).Select("", _LowDateName & " ASC")(i)(_LowDateName) Is DBNull.Value Then Exit Sub
         _LowDate = Ds.Tables(strdtItems).Select("", _LowDateName & " ASC")(i)(_LowDateName)
-        ' Nulls also sort first here, so a single null high date makes the range end one hour from
-        ' now instead of at the latest high date.
-        If Ds.Tables(strdtItems).Select("", _HighDateName & " ASC")(0)(_HighDateName) Is DBNull.Value Then
+        ' Nulls sort last when descending, so the range ends one hour from now only when no item
+        ' has a high date.
+        If Ds.Tables(strdtItems).Select("", _HighDateName & " DESC")(0)(_HighDateName) Is DBNull.Value Then
             _HighDate = Now.AddHours(1)
         Else
             _HighDate = Ds.Tables(strdtItems).Select("", _HighDateName & " DESC")(0)(_HighDateName)
@@ -401,7 +409,6 @@ Public Class PlanBoard
         Dim g As System.Drawing.Graphics = e.Graphics
 
         'Add axis name label
-        Dim lbl As New System.Windows.Forms.Label
         With lbl
             .Left = _Spacer
             .Top = _RowHeight
@@ -432,10 +439,13 @@ Public Class PlanBoard
         g.DrawLine(myPen, i, _
         _RowHeight + _Spacer, i, Me.Height - _RowHeight - _Spacer)
         myPen.Width = 1
+        Dim iLabel As Integer = 0
         Do While i < Grid
             g.DrawLine(myPen, i, _
             _RowHeight + _Spacer, i, Me.Height - _RowHeight - _Spacer)
-            Dim lbl2 As New System.Windows.Forms.Label
+            If iLabel = _DateLabels.Count Then _DateLabels.Add(New System.Windows.Forms.Label)
+            Dim lbl2 As System.Windows.Forms.Label = _DateLabels(iLabel)
+            iLabel = iLabel + 1
             With lbl2
                 .AutoSize = True
                 ' The first label always carries the date, plus the time unless the range is
@@ -472,8 +482,13 @@ Public Class PlanBoard
             tempDate = tempDate.AddHours(HorizontalScale)
             i = i + _GridWidth
         Loop
+        myPen.Dispose()
+        ' Date labels left over from a wider board are removed.
+        Do While _DateLabels.Count > iLabel
+            _DateLabels(iLabel).Dispose()
+            _DateLabels.RemoveAt(iLabel)
+        Loop
         'Add title label
-        Dim lbl10 As New System.Windows.Forms.Label
         With lbl10
             .AutoSize = True
             .Text = "Belralio B.V."
@@ -483,24 +498,24 @@ Public Class PlanBoard
             .Width = 120
             .TextAlign = System.Drawing.ContentAlignment.MiddleCenter
             .ForeColor = Color.Blue
-            .Font = New Font("Cooper BlkIt Bt", 25, FontStyle.Bold)
+            .Font = _TitleFont
         End With
         Me.Controls.Add(lbl10)
     End Sub
     ''' <summary>
-    ''' Returns the hours between grid lines and sets the per-pixel scale. The Parent must already
-    ''' be set, because its width is read here.
+    ''' Returns the hours between grid lines and sets the per-pixel scale over the board's own
+    ''' width, which the grid is drawn over.
     ''' </summary>
     Private Function DrawScale() As Single
-        ' Number of grid columns that fit beside the label area. With a parent 750 wide, offset
+        ' Number of grid columns that fit beside the label area. With a board 750 wide, offset
         ' 160 and grid width 100: (750 - 10 - 160) / 100 = 5.8.
-        Dim PagewidthPoint As Single = (Me.Parent.Width - 10 - _XOffset) / _GridWidth
+        Dim PagewidthPoint As Single = (Me.Width - 10 - _XOffset) / _GridWidth
         ' With a 2003-hour range and 5.8 columns, that is about 345 hours per grid line. Equal low
         ' and high dates give 0, so every label shows the same date.
         Dim HorizontalScale As Single = DateDiff(DateInterval.Hour, _LowDate, _HighDate) / PagewidthPoint
         ZeroHour = DateDiff(DateInterval.Hour, CType("1-1-2000", Date), _LowDate)
         ' Hours per pixel of grid width. For example, 2003 / (750 - 2 - 160) is about 3.41.
-        HoursPerPoint = DateDiff(DateInterval.Hour, _LowDate, _HighDate) / (Me.Parent.Width - _Spacer - _XOffset)
+        HoursPerPoint = DateDiff(DateInterval.Hour, _LowDate, _HighDate) / (Me.Width - _Spacer - _XOffset)
         ' A range of at most 24 hours gets time-only labels after the first. A range over 168
         ' hours gets date-only labels. Ranges in between show date and time on every label.
         If DateDiff(DateInterval.Hour, _LowDate, _HighDate) <= 24 Then

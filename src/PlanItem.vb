@@ -268,8 +268,8 @@ Public Class PlanItem
       PI_BeginDateLockStat = _BeginDateLockStat
       PI_EndDateLockStat = _EndDateLockStat
 
-      ' Locking the whole item locks both ends for drawing only; the lock properties themselves
-      ' are unchanged.
+      ' Locking the whole item locks both ends for drawing and dragging; the lock properties
+      ' themselves are unchanged.
       If _ItemLocked Then
          PI_BeginDateLockStat = True
          PI_EndDateLockStat = True
@@ -446,6 +446,10 @@ Public Class PlanItem
          .SendToBack()
       End With
 
+      ' Lock markers from an earlier Put are removed before the current locks are drawn.
+      For Each rtb As RichTextBox In Me.Controls.OfType(Of RichTextBox)().ToArray()
+         rtb.Dispose()
+      Next
       If PI_BeginDateLockStat Then
          Dim rtb1 As New RichTextBox
          With rtb1
@@ -610,11 +614,13 @@ Public Class PlanItem
    Private bLeftMove As Boolean = False
    Private bRightMove As Boolean = False
    Private bMove As Boolean = False
+   Private bMoved As Boolean = False
    Private MouseStart As Integer
    Private Sub PlanItem_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
       bLeftMove = False
       bRightMove = False
       bMove = False
+      bMoved = False
 
       ' This sets the grab zone at each end. Under twice the zone width it becomes a third of
       ' the width, so 30 px gives 10. Over 100 px it resets to 25. In between, the last value
@@ -627,15 +633,14 @@ Public Class PlanItem
       End If
       MouseStart = e.X
       ' The left edge is tested first, then the right edge. Moving the whole bar needs neither
-      ' end locked. These tests read the lock properties, not the row values Put uses for
-      ' drawing.
-      If MouseStart < _MouseDev And _BeginDateLockStat = False And _ItemLocked = False Then
+      ' end locked. These tests read the locks that Put drew, from the row or the properties.
+      If MouseStart < _MouseDev And PI_BeginDateLockStat = False And _ItemLocked = False Then
          bLeftMove = True
          Cursor.Current = Cursors.PanWest
-      ElseIf MouseStart > Me.Width - _MouseDev And _EndDateLockStat = False And _ItemLocked = False Then
+      ElseIf MouseStart > Me.Width - _MouseDev And PI_EndDateLockStat = False And _ItemLocked = False Then
          bRightMove = True
          Cursor.Current = Cursors.PanEast
-      ElseIf _ItemLocked = False And Not _BeginDateLockStat And Not _EndDateLockStat Then
+      ElseIf _ItemLocked = False And Not PI_BeginDateLockStat And Not PI_EndDateLockStat Then
          bMove = True
          Cursor.Current = Cursors.Hand
       Else
@@ -684,6 +689,7 @@ Public Class PlanItem
       Else
          Exit Sub
       End If
+      bMoved = True
 
       ' Only the label text follows the drag; the labels keep the position set on hover.
       Me.Parent.Controls.Add(lblDatIn)
@@ -713,11 +719,11 @@ Public Class PlanItem
       bLeftMove = False
       bRightMove = False
       bMove = False
-      If PlanItemRow Is Nothing Or lblDatIn.Text = "" Then Exit Sub
+      If PlanItemRow Is Nothing Or Not bMoved Then Exit Sub
       With PlanItemRow
          ' The row gets dates parsed back from the label text with the pattern they were written
-         ' with, so they carry no time of day. A click before any hover or drag leaves the row as
-         ' it is. Both date field names must be set.
+         ' with, so they carry no time of day. A click without a drag, or on a locked item, leaves
+         ' the row as it is. Both date field names must be set.
          .Item(_LowDateName) = Date.ParseExact(lblDatIn.Text, "dd-MM-yyyy", Nothing)
          _BeginDate = Date.ParseExact(lblDatIn.Text, "dd-MM-yyyy", Nothing)
          .Item(_HighDateName) = Date.ParseExact(lblDatOut.Text, "dd-MM-yyyy", Nothing)

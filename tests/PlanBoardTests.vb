@@ -27,11 +27,11 @@ Public Class PlanBoardTests
         Return ds
     End Function
 
-    ' A board on a parent panel 762 wide, so that with the defaults one pixel is one hour.
-    Private Shared Function NewBoard(ByVal ds As DataSet, Optional ByVal parentWidth As Integer = 762, _
+    ' A board 762 wide on a wider panel; with the defaults one pixel of the board is one hour.
+    Private Shared Function NewBoard(ByVal ds As DataSet, Optional ByVal width As Integer = 762, _
     Optional ByVal setup As Action(Of PlanBoard) = Nothing, Optional ByVal bReadOnly As Boolean = False) As PlanBoard
-        Dim host As New Panel With {.Width = parentWidth, .Height = 500}
-        Dim board As New PlanBoard
+        Dim host As New Panel With {.Width = 1000, .Height = 500}
+        Dim board As New PlanBoard With {.Width = width}
         host.Controls.Add(board)
         If setup IsNot Nothing Then setup(board)
         board.DrawPlanning(ds, "dtPlanBoard", "dtPlanItems", bReadOnly)
@@ -79,7 +79,7 @@ Public Class PlanBoardTests
         Dim ds As DataSet = NewData()
         ds.Tables(1).Rows.Clear()
         ds.Tables(1).Rows.Add(10, 1, "Job", Date.Parse(low, CultureInfo.InvariantCulture), Date.Parse(high, CultureInfo.InvariantCulture))
-        ' A parent 770 wide gives six grid columns of 100 px beside the 160 px offset.
+        ' A board 770 wide gives six grid columns of 100 px beside the 160 px offset.
         Dim board As PlanBoard = NewBoard(ds, 770, Sub(b) b.RowsAxisName = "Machines")
         Using bmp As New Bitmap(board.Width, board.Height), g As Graphics = Graphics.FromImage(bmp)
             Raise(board, "OnPaint", New PaintEventArgs(g, board.ClientRectangle))
@@ -90,13 +90,21 @@ Public Class PlanBoardTests
         Assert.Equal("Machines", LabelTexts(board, board.RowHeight))
         ' Date labels sit one spacer below the bottom axis at 500 - 2 * (10 + 2).
         Assert.Equal(labels, LabelTexts(board, 478))
+        ' A repaint of a narrower board sets the labels anew: one axis name and five dates.
+        board.Width = 670
+        Using bmp As New Bitmap(670, 500), g As Graphics = Graphics.FromImage(bmp)
+            Raise(board, "OnPaint", New PaintEventArgs(g, board.ClientRectangle))
+        End Using
+        Assert.Equal("Machines", LabelTexts(board, board.RowHeight))
+        Assert.Equal(5, LabelTexts(board, 478).Split("|"c).Length)
     End Sub
 
     <Fact>
     Public Sub DrawPlanningMakesARowPerObjectAndABarPerItem()
         Dim ds As DataSet = NewData()
-        ' An item with no begin date is left out of the date range.
+        ' Items with no begin date or no end date leave the range to the other items.
         ds.Tables(1).Rows.Add(12, 9, "Undated", DBNull.Value, #3/20/2026#)
+        ds.Tables(1).Rows.Add(13, 9, "Open", #3/20/2026#, DBNull.Value)
         Dim board As PlanBoard = NewBoard(ds)
         Assert.Equal("A", LabelTexts(board, 24))
         Assert.Equal("B", LabelTexts(board, 36))
@@ -185,6 +193,23 @@ Public Class PlanBoardTests
     End Sub
 
     <Fact>
+    Public Sub AnItemsOwnLockColumnsMarkItOnceAPutAndStopItsDrags()
+        Dim ds As DataSet = NewData()
+        ds.Tables(1).Columns.Add("BeginLocked", GetType(Boolean))
+        ds.Tables(1).Rows(0)("BeginLocked") = True
+        Dim host As New Panel
+        Dim p As New PlanItem With {.Parent = host, .ItemsDatatable = "dtPlanItems", .ItemsDatatableID = "dtPlanItemsID", _
+            .ItemsLowDate = "LowDate", .ItemsHighDate = "HighDate", .HoursPerPoint = 1, .ItemsStartDateStatusField = "BeginLocked"}
+        host.CreateControl()
+        p.Put(ds, 10)
+        p.Put(ds, 10)
+        Assert.Equal("<:R", Locks(p))
+        ds.Tables(1).Rows(0)("BeginLocked") = False
+        p.Put(ds, 10)
+        Assert.Equal(":LRM", Locks(p))
+    End Sub
+
+    <Fact>
     Public Sub HoverShowsTheDatesBelowAndTheNameAboveANarrowBar()
         Dim board As PlanBoard = NewBoard(NewData())
         Dim a As PlanItem = Item(board, 11)
@@ -213,10 +238,13 @@ Public Class PlanBoardTests
     End Sub
 
     <Fact>
-    Public Sub AClickBeforeAnyHoverLeavesTheRow()
+    Public Sub AClickWithoutADragLeavesTheRow()
         Dim ds As DataSet = NewData()
-        Drag(Item(NewBoard(ds), 11), 180, 180)
-        Assert.Equal(#3/11/2026#, ds.Tables(1).Rows(1)("LowDate"))
+        ds.Tables(1).Rows(1)("LowDate") = #3/11/2026 10:00:00 AM#
+        Dim a As PlanItem = Item(NewBoard(ds), 11)
+        Raise(a, "OnMouseHover", EventArgs.Empty)
+        Drag(a, 180, 180)
+        Assert.Equal(#3/11/2026 10:00:00 AM#, ds.Tables(1).Rows(1)("LowDate"))
     End Sub
 
     <Fact>
