@@ -61,8 +61,8 @@ Public Class PlanBoard
     ''' The axis name, title and date labels and the title font, made once and reused by every
     ''' paint, so repaints add no controls.
     ''' </summary>
-    Private lbl As New System.Windows.Forms.Label
-    Private lbl10 As New System.Windows.Forms.Label
+    Private lblAxisName As New System.Windows.Forms.Label
+    Private lblTitle As New System.Windows.Forms.Label
     Private _DateLabels As New List(Of System.Windows.Forms.Label)
     Private _TitleFont As New Font("Cooper BlkIt Bt", 25, FontStyle.Bold)
     Public Sub New()
@@ -409,13 +409,13 @@ Public Class PlanBoard
         Dim g As System.Drawing.Graphics = e.Graphics
 
         'Add axis name label
-        With lbl
+        With lblAxisName
             .Left = _Spacer
             .Top = _RowHeight
             .Text = _YAxName
             .ForeColor = Color.Red
         End With
-        Me.Controls.Add(lbl)
+        Me.Controls.Add(lblAxisName)
         tempX = _XOffset
         Grid = Me.Width - _Spacer
         ' Leaves two row heights plus spacers below the bottom axis for the date labels.
@@ -444,9 +444,9 @@ Public Class PlanBoard
             g.DrawLine(myPen, i, _
             _RowHeight + _Spacer, i, Me.Height - _RowHeight - _Spacer)
             If iLabel = _DateLabels.Count Then _DateLabels.Add(New System.Windows.Forms.Label)
-            Dim lbl2 As System.Windows.Forms.Label = _DateLabels(iLabel)
+            Dim lblDate As System.Windows.Forms.Label = _DateLabels(iLabel)
             iLabel = iLabel + 1
-            With lbl2
+            With lblDate
                 .AutoSize = True
                 ' The first label always carries the date, plus the time unless the range is
                 ' longer than a week.
@@ -476,7 +476,7 @@ Public Class PlanBoard
                 .Left = i - .Width / 2
                 .Visible = True
             End With
-            Me.Controls.Add(lbl2)
+            Me.Controls.Add(lblDate)
             ' Each grid line is _GridWidth pixels to the right of the previous one and
             ' HorizontalScale hours later.
             tempDate = tempDate.AddHours(HorizontalScale)
@@ -489,7 +489,7 @@ Public Class PlanBoard
             _DateLabels.RemoveAt(iLabel)
         Loop
         'Add title label
-        With lbl10
+        With lblTitle
             .AutoSize = True
             .Text = "Belralio B.V."
             .Top = 0
@@ -500,7 +500,7 @@ Public Class PlanBoard
             .ForeColor = Color.Blue
             .Font = _TitleFont
         End With
-        Me.Controls.Add(lbl10)
+        Me.Controls.Add(lblTitle)
     End Sub
     ''' <summary>
     ''' Returns the hours between grid lines and sets the per-pixel scale over the board's own
