@@ -403,8 +403,7 @@ Public Class PlanBoard
         Dim bFirst As Boolean = False
         Dim i As Single
         Dim Grid As Single
-        Dim tempX As Single
-        Dim tempY As Single
+        Dim BottomAxisY As Single
 
         Dim g As System.Drawing.Graphics = e.Graphics
 
@@ -416,10 +415,9 @@ Public Class PlanBoard
             .ForeColor = Color.Red
         End With
         Me.Controls.Add(lblAxisName)
-        tempX = _XOffset
         Grid = Me.Width - _Spacer
         ' Leaves two row heights plus spacers below the bottom axis for the date labels.
-        tempY = Me.Height - 2 * (_RowHeight + _Spacer)
+        BottomAxisY = Me.Height - 2 * (_RowHeight + _Spacer)
         Dim myPen As New System.Drawing.Pen(_GridColor)
         With myPen
             .Width = 2
@@ -428,12 +426,12 @@ Public Class PlanBoard
         End With
         ' The bottom axis and the header line both start half the offset to the left of the first
         ' grid line.
-        g.DrawLine(myPen, tempX - _XOffset / 2, _
-        tempY, Grid, tempY)
-        g.DrawLine(myPen, tempX - _XOffset / 2, _
+        g.DrawLine(myPen, _XOffset / 2, _
+        BottomAxisY, Grid, BottomAxisY)
+        g.DrawLine(myPen, _XOffset / 2, _
         _RowHeight + 2 * _Spacer, Grid, _RowHeight + 2 * _Spacer)
-        i = tempX
-        Dim tempDate As DateTime = _LowDate
+        i = _XOffset
+        Dim GridDate As DateTime = _LowDate
         'Draw Vertical Lines
         Grid = Me.Width - 10
         g.DrawLine(myPen, i, _
@@ -452,34 +450,34 @@ Public Class PlanBoard
                 ' longer than a week.
                 If Not bFirst Then
                     If bDate Then
-                        .Text = Format(tempDate, "dd-MM-yyyy")
+                        .Text = Format(GridDate, "dd-MM-yyyy")
                     Else
-                        .Text = Format(tempDate, "dd-MM-yyyy HH:mm")
+                        .Text = Format(GridDate, "dd-MM-yyyy HH:mm")
                     End If
                     bFirst = True
                 Else
                     If bDate Then
-                        .Text = Format(tempDate, "dd-MM-yyyy")
+                        .Text = Format(GridDate, "dd-MM-yyyy")
                     ElseIf bTime Then
                         ' Hours since that day's midnight. A value below one grid step means this
                         ' is the first label of a new day, so it also shows the date.
-                        If DateDiff(DateInterval.Minute, Date.ParseExact(Format(tempDate, "dd-MM-yyyy"), "dd-MM-yyyy", Nothing), tempDate) / 60 < HorizontalScale Then
-                            .Text = Format(tempDate, "dd-MM-yyyy HH:mm")
+                        If DateDiff(DateInterval.Minute, Date.ParseExact(Format(GridDate, "dd-MM-yyyy"), "dd-MM-yyyy", Nothing), GridDate) / 60 < HorizontalScale Then
+                            .Text = Format(GridDate, "dd-MM-yyyy HH:mm")
                         Else
-                            .Text = Format(tempDate, "HH:mm")
+                            .Text = Format(GridDate, "HH:mm")
                         End If
                     Else
-                        .Text = Format(tempDate, "dd-MM-yyyy HH:mm")
+                        .Text = Format(GridDate, "dd-MM-yyyy HH:mm")
                     End If
                 End If
-                .Top = tempY + _Spacer
+                .Top = BottomAxisY + _Spacer
                 .Left = i - .Width / 2
                 .Visible = True
             End With
             Me.Controls.Add(lblDate)
             ' Each grid line is _GridWidth pixels to the right of the previous one and
             ' HorizontalScale hours later.
-            tempDate = tempDate.AddHours(HorizontalScale)
+            GridDate = GridDate.AddHours(HorizontalScale)
             i = i + _GridWidth
         Loop
         myPen.Dispose()
