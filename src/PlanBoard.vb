@@ -272,7 +272,7 @@ Public Class PlanBoard
     Private Sub AddRow(ByRef _PlanRow As PlanRow)
         _PlanRow.Parent = Me
         ' Vertical position of the row: with the defaults, row 3 sits at 3 * (10 + 2) = 36 pixels.
-        Dim RowHeight As Integer = _CurrentItemRow * (_RowHeight + _Spacer)
+        Dim RowTop As Integer = _CurrentItemRow * (_RowHeight + _Spacer)
         If DateDiff(DateInterval.Year, _LowDate, _HighDate) > 0 Then
         ElseIf DateDiff(DateInterval.DayOfYear, _LowDate, _HighDate) > 0 Then
         ElseIf DateDiff(DateInterval.DayOfYear, _LowDate, _HighDate) > 0 Then
@@ -282,7 +282,7 @@ Public Class PlanBoard
     End Sub
     Private Sub AddRow(ByRef _PlanRow As PlanRow, ByVal Index As Integer, Optional ByVal Overwrite As Boolean = False)
         _PlanRow.Parent = Me
-        Dim RowHeight As Integer = Index * (_RowHeight + _Spacer)
+        Dim RowTop As Integer = Index * (_RowHeight + _Spacer)
         Dim ColsWidth As Integer = Me.Width / DateDiff(DateInterval.DayOfYear, _LowDate, _HighDate)
     End Sub
     Private Sub AddRow(ByRef dsDataset As DataSet, ByVal strRowTable As String, ByVal strRowTableIndex As String, _
@@ -325,7 +325,7 @@ Public Class PlanBoard
         Dim HorizontalScale As Single = DrawScale()
         ' Object rows are numbered from 2 upward, one per row, in the order of the name sort.
         _CurrentItemRow = 2
-        For Each RowRow As DataRow In Ds.Tables(strdtRows).Select("", _RowsName & " ASC")
+        For Each drRow As DataRow In Ds.Tables(strdtRows).Select("", _RowsName & " ASC")
             Dim PlanRow As New PlanRow
             With PlanRow
                 .Parent = Me
@@ -333,7 +333,7 @@ Public Class PlanBoard
                 .DataTable = Ds.Tables(strdtItems)
                 .RowsDataTable = strdtRows
                 .RowsDataTableID = _RowsID
-                .RowsDataTableIndex = RowRow(_RowsID)
+                .RowsDataTableIndex = drRow(_RowsID)
                 .RowHeight = _RowHeight
                 .Spacer = _Spacer
                 .ItemsDatatable = strdtItems
@@ -369,7 +369,7 @@ Public Class PlanBoard
                 .XOffSet = _XOffset
                 .ZeroHour = ZeroHour
                 .HoursPerPoint = HoursPerPoint
-                .ObjectName = RowRow(_RowsName) & ""
+                .ObjectName = drRow(_RowsName) & ""
             End With
             PlanRow.Show(Ds, bReadOnly)
             _CurrentItemRow = _CurrentItemRow + 1
@@ -507,10 +507,10 @@ Public Class PlanBoard
     Private Function DrawScale() As Single
         ' Number of grid columns that fit beside the label area. With a board 750 wide, offset
         ' 160 and grid width 100: (750 - 10 - 160) / 100 = 5.8.
-        Dim PagewidthPoint As Single = (Me.Width - 10 - _XOffset) / _GridWidth
+        Dim GridColumns As Single = (Me.Width - 10 - _XOffset) / _GridWidth
         ' With a 2003-hour range and 5.8 columns, that is about 345 hours per grid line. Equal low
         ' and high dates give 0, so every label shows the same date.
-        Dim HorizontalScale As Single = DateDiff(DateInterval.Hour, _LowDate, _HighDate) / PagewidthPoint
+        Dim HorizontalScale As Single = DateDiff(DateInterval.Hour, _LowDate, _HighDate) / GridColumns
         ZeroHour = DateDiff(DateInterval.Hour, CType("1-1-2000", Date), _LowDate)
         ' Hours per pixel of grid width. For example, 2003 / (750 - 2 - 160) is about 3.41.
         HoursPerPoint = DateDiff(DateInterval.Hour, _LowDate, _HighDate) / (Me.Width - _Spacer - _XOffset)
