@@ -330,10 +330,6 @@ Public Class PlanItem
             End If
             .Height = Me.Height + 10
             .BorderStyle = System.Windows.Forms.BorderStyle.None
-            Dim br1 As Single = Me.BackColor.GetBrightness
-            Dim r1 As Single = Me.BackColor.R
-            Dim g1 As Single = Me.BackColor.G
-            Dim b1 As Single = Me.BackColor.B
             If (Me.BackColor.R > 200 And Me.BackColor.G < 100 And Me.BackColor.B < 100) = True Then
                .BackColor = Color.White
             Else
@@ -369,7 +365,7 @@ Public Class PlanItem
 
       If Not DS Is Nothing Then
          Dim Selection As String
-         Selection = _ItemsID & " = " & CStr(Index)
+         Selection = _ItemsID & " = " & Index
          ' This takes the row whose ID field equals Index; indexing (0) throws when no row
          ' matches. A Nothing DS keeps the row from the previous call.
          PlanItemRow = DS.Tables(_Items).Select(Selection)(0)
@@ -563,7 +559,7 @@ Public Class PlanItem
       ' When the labels overlap, each moves out by half the overlap. A start label spanning 100
       ' to 180 and an end label at 160 give dist 10, so they move to 90 and 170.
       If lblDatOut.Left < (lblDatIn.Left + lblDatIn.Width) Then
-         dist = CSng((lblDatIn.Left + lblDatIn.Width) - lblDatOut.Left) / 2
+         dist = ((lblDatIn.Left + lblDatIn.Width) - lblDatOut.Left) / 2
          lblDatIn.Left = CInt(lblDatIn.Left - dist)
          lblDatOut.Left = CInt(lblDatOut.Left + dist)
 
@@ -673,19 +669,13 @@ Public Class PlanItem
       End If
 
       If bLeftMove Then
-         Dim l As Integer
-         l = Me.Left
          ' Left and Width change by opposite amounts, so the right edge stays put.
-         Me.Left = l - Dist
+         Me.Left = Me.Left - Dist
          Me.Width = Me.Width + Dist
       ElseIf bRightMove Then
-         Dim l As Integer
-         l = Me.Width
-         Me.Width = l - Dist
+         Me.Width = Me.Width - Dist
       ElseIf bMove Then
-         Dim l As Integer
-         l = Me.Left
-         Me.Left = l - Dist
+         Me.Left = Me.Left - Dist
       Else
          Exit Sub
       End If
