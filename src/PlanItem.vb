@@ -33,7 +33,7 @@ Public Class PlanItem
    Private _NameBeginLockStat As String = ""
    Private _NameEndLockStat As String = ""
    Private _NameLockStat As String = ""
-   Private _NameItemColor As String = ""
+   Private _NameBackColor As String = ""
    Private _NameForeColor As String = ""
    Private _NameLabel As String = ""
 
@@ -152,10 +152,10 @@ Public Class PlanItem
 
    Public Property ItemsBackColorField() As String
       Get
-         ItemsBackColorField = _NameItemColor
+         ItemsBackColorField = _NameBackColor
       End Get
       Set(ByVal Value As String)
-         _NameItemColor = Value
+         _NameBackColor = Value
       End Set
    End Property
 
@@ -280,8 +280,8 @@ Public Class PlanItem
       End If
 
       ' With a color field name set, the row must already have been loaded by Put(DS, Index).
-      If _NameItemColor & "" <> "" Then
-         Me.BackColor = CType(PlanItemRow(_NameItemColor), Color)
+      If _NameBackColor & "" <> "" Then
+         Me.BackColor = CType(PlanItemRow(_NameBackColor), Color)
       End If
       If _NameForeColor & "" <> "" Then
          Me.ForeColor = CType(PlanItemRow(_NameForeColor), Color)
@@ -347,15 +347,15 @@ Public Class PlanItem
 
       'create a graphics object
       Dim grfx As System.Drawing.Graphics = Me.CreateGraphics
-      Dim bluePen As New System.Drawing.Pen(System.Drawing.Color.Red)
-      bluePen.Alignment = System.Drawing.Drawing2D.PenAlignment.Center
-      bluePen.Width = 5
+      Dim redPen As New System.Drawing.Pen(System.Drawing.Color.Red)
+      redPen.Alignment = System.Drawing.Drawing2D.PenAlignment.Center
+      redPen.Width = 5
 
       'optional: clear anything that was there
       grfx.Clear(Color.White)
 
       'draw the new line
-      grfx.DrawLine(bluePen, 0, 0, Me.Width, Me.Height)
+      grfx.DrawLine(redPen, 0, 0, Me.Width, Me.Height)
 
       'dispose of the graphics object
       grfx.Dispose()
@@ -415,8 +415,8 @@ Public Class PlanItem
          Me.Text = CType(PlanItemRow(_NameLabel), String)
       End If
 
-      If _NameItemColor & "" <> "" Then
-         Me.BackColor = CType(PlanItemRow(_NameItemColor), Color)
+      If _NameBackColor & "" <> "" Then
+         Me.BackColor = CType(PlanItemRow(_NameBackColor), Color)
       End If
       If _NameForeColor & "" <> "" Then
          Me.ForeColor = CType(PlanItemRow(_NameForeColor), Color)
