@@ -326,15 +326,15 @@ Public Class PlanRow
             ' Index 3 with RowHeight 10 and Spacer 2 gives 3 * (10 + 2) = 36. Index 0 sits at the
             ' top edge.
             .Top = _RowIndex * (_RowHeight + _Spacer)
-            Dim FilterField As String
+            Dim RowFilter As String
             ' Appending "" makes Nothing and an empty string both mean "not set". The same test is
             ' used for every field name setting.
             If _RowsName & "" <> "" Then
                 ' The row's ID is looked up by _RowsIndex and then pasted into a filter expression
                 ' without quotes, so the ID column must hold numbers. If no row matches, (0) on
                 ' the empty result throws IndexOutOfRangeException.
-                FilterField = _RowsID & " = " & dt.Select(_RowsID & " = " & _RowsIndex)(0)(_RowsID)
-                .Text = dt.Select(FilterField)(0)(_RowsName)
+                RowFilter = _RowsID & " = " & dt.Select(_RowsID & " = " & _RowsIndex)(0)(_RowsID)
+                .Text = dt.Select(RowFilter)(0)(_RowsName)
             Else
                 .Text = _ObjectName
             End If
@@ -345,7 +345,7 @@ Public Class PlanRow
         ' The items table is filtered on the rows table's ID column name, so both tables must use
         ' the same name for it. Items come in ascending order of the low date column. A row with
         ' no items shows only its label.
-        For Each dr As DataRow In ds.Tables(_Items).Select(SelectFilter, _LowDateName & " " & "ASC")
+        For Each dr As DataRow In ds.Tables(_Items).Select(SelectFilter, _LowDateName & " ASC")
             Dim ItemObject As New PlanBoardClass.PlanItem
             With ItemObject
                 .DataSource = ds
