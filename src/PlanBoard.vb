@@ -461,7 +461,7 @@ Public Class PlanBoard
                     ElseIf bTime Then
                         ' Hours since that day's midnight. A value below one grid step means this
                         ' is the first label of a new day, so it also shows the date.
-                        If DateDiff(DateInterval.Minute, Date.ParseExact(Format(GridDate, "dd-MM-yyyy"), "dd-MM-yyyy", Nothing), GridDate) / 60 < HorizontalScale Then
+                        If DateDiff(DateInterval.Minute, GridDate.Date, GridDate) / 60 < HorizontalScale Then
                             .Text = Format(GridDate, "dd-MM-yyyy HH:mm")
                         Else
                             .Text = Format(GridDate, "HH:mm")
